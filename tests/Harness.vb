@@ -50,6 +50,11 @@ Module Harness
         Return messages
     End Function
 
+    ''' <summary>Calls one of the form's private methods.</summary>
+    Function CallPrivate(form As Form, name As String, ParamArray args() As Object) As Object
+        Return form.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, args)
+    End Function
+
     Private Function MessageText(dialog As Form) As String
         Dim field = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Return If(field Is Nothing, dialog.Text, CStr(field.GetValue(dialog)))

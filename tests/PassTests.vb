@@ -1,0 +1,115 @@
+Imports System.Globalization
+Imports System.Text.RegularExpressions
+
+Public Class PassTests
+    Const Tle2 As String = "2 25544  51.6400 208.9163 0006317  69.9862  25.2906 15.49560066 10001"
+    Shared ReadOnly Row As New Regex("^(\d{4}-\d\d-\d\d \d\d:\d\d)  Az= *([\d.]+)°  El= *(-?[\d.]+)°  Range= *([\d.]+) km(  Orbit= (\d+))?$")
+
+    ''' <summary>An ISS orbit whose epoch is now (the pass window is always today's).</summary>
+    Private Shared Function IssTle(epoch As DateTime, Optional bstar As String = " 10270-3") As String
+        Dim day As Double = epoch.DayOfYear + epoch.TimeOfDay.TotalDays
+        Return $"1 25544U 98067A   {epoch:yy}{day.ToString("000.00000000", CultureInfo.InvariantCulture)}  .00016717  00000-0 {bstar} 0  9005" & vbCrLf & Tle2
+    End Function
+
+    ''' <summary>Fills in the TLE and a station in Tokyo, then clicks "通過時刻" and saves.</summary>
+    Private Shared Function Predict(button As Button, tle As TextBox, station() As TextBox, folder As String, elements As String) As String
+        tle.Text = elements
+        station(0).Text = "139.7"
+        station(1).Text = "35.7"
+        station(2).Text = "40"
+        Assert.Equal({"予測データの出力が完了しました。"}, Click(button).Skip(1))
+        Return Path.Combine(folder, "SGP4Data", "iss_pass.txt")
+    End Function
+
+    ''' <summary>
+    ''' Checks the passes of an ISS-like orbit seen from Tokyo: each lasts minutes, its rows a
+    ''' minute apart, above the horizon at low-orbit ranges, and opens with its orbit number.
+    ''' </summary>
+    Private Shared Sub AssertIssPasses(file As String, epoch As DateTime)
+        Dim passes = IO.File.ReadAllText(file).Split({Environment.NewLine & Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.InRange(passes.Length, 9, 30)
+        Dim start As DateTime = TimeZoneInfo.ConvertTimeFromUtc(DateTime.UtcNow, TimeZoneInfo.Local).Date
+        For Each pass In passes
+            Dim rows = pass.Trim().Split({Environment.NewLine}, StringSplitOptions.None).Select(Function(line) Row.Match(line)).ToArray()
+            Assert.All(rows, Sub(r) Assert.True(r.Success))
+            Assert.InRange(rows.Length, 1, 12)
+            Dim times = rows.Select(Function(r) DateTime.ParseExact(r.Groups(1).Value, "yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture)).ToArray()
+            Assert.InRange(times(0), start, start.AddDays(3))
+            Assert.All(times.Skip(1).Zip(times, Function(a, b) (a - b).TotalMinutes), Sub(gap) Assert.Equal(1.0, gap))
+            Assert.All(rows, Sub(r) Assert.InRange(Double.Parse(r.Groups(3).Value, CultureInfo.InvariantCulture), 0.0, 90.0))
+            Assert.All(rows, Sub(r) Assert.InRange(Double.Parse(r.Groups(4).Value, CultureInfo.InvariantCulture), 400.0, 2500.0))
+            Assert.All(rows.Skip(1), Sub(r) Assert.False(r.Groups(6).Success))
+            Dim revolutions As Double = (times(0).AddHours(-9) - epoch).TotalDays * 15.49560066
+            Assert.Equal(1000 + CInt(Math.Floor(revolutions)) + 1, Integer.Parse(rows(0).Groups(6).Value))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TrackerPredictsThePasses()
+        Dim folder As String = NewDataFolder()
+        Dim epoch As DateTime = DateTime.UtcNow
+        Using form = Shown(Of SGP4Wrapp.Form1)()
+            AssertIssPasses(Predict(form.Button3, form.TextBox1, {form.TextBox3, form.TextBox4, form.TextBox5}, folder, IssTle(epoch)), epoch)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SatellitePredictsThePasses()
+        Dim folder As String = NewDataFolder()
+        Dim epoch As DateTime = DateTime.UtcNow
+        Using form = Shown(Of ISS_Satellite.Form1)()
+            AssertIssPasses(Predict(form.Button2, form.TextBox1, {form.TextBox2, form.TextBox3, form.TextBox4}, folder, IssTle(epoch)), epoch)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EpochYearsFrom57To99AreInThe1900s()
+        Dim folder As String = NewDataFolder()
+        ' Without drag (B* = 0) the orbit keeps its height for the decades since.
+        Dim epoch As New DateTime(1999, 12, 16, 12, 0, 0)
+        Using form = Shown(Of SGP4Wrapp.Form1)()
+            AssertIssPasses(Predict(form.Button3, form.TextBox1, {form.TextBox3, form.TextBox4, form.TextBox5}, folder, IssTle(epoch, " 00000-0")), epoch)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancellingTheSaveDialogWritesNothing()
+        Dim folder As String = NewDataFolder()
+        Using form = Shown(Of SGP4Wrapp.Form1)()
+            form.TextBox1.Text = IssTle(DateTime.UtcNow)
+            Assert.Single(Click(form.Button3, accept:=False))
+        End Using
+        Assert.Empty(Directory.GetFiles(Path.Combine(folder, "SGP4Data")))
+    End Sub
+
+    <Fact>
+    Public Sub GmstAtJ2000()
+        Using tracker As New SGP4Wrapp.Form1(), satellite As New ISS_Satellite.Form1()
+            Assert.Equal(280.46061837 * Math.PI / 180, CDbl(CallPrivate(tracker, "GetGMST", 0.0)), 12)
+            Assert.Equal(280.46061837 * Math.PI / 180, CDbl(CallPrivate(satellite, "GetGMST", 0.0)), 12)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AzimuthAndElevationOverheadAndOnTheHorizon()
+        ' A station at 0°N 0°E; up is +X, east +Y and north +Z.
+        Dim station = (6378.137, 0.0, 0.0)
+        Using tracker As New SGP4Wrapp.Form1(), satellite As New ISS_Satellite.Form1()
+            Assert.Equal(90.0, tracker.CalculateAzEl((6778.137, 0.0, 0.0), station, 0, 0).Item2, 9)
+            Assert.Equal((90.0, 0.0), tracker.CalculateAzEl((6378.137, 500.0, 0.0), station, 0, 0))
+            Assert.Equal(90.0, satellite.CalculateAzEl((6778.137, 0.0, 0.0), station, 0, 0).Elevation, 9)
+            Assert.Equal((0.0, 0.0), satellite.CalculateAzEl((6378.137, 0.0, 500.0), station, 0, 0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EciToEcefTurnsByGmst()
+        ' Ninety degrees of the earth's turn puts the inertial X axis at -Y on the earth.
+        Using tracker As New SGP4Wrapp.Form1(), satellite As New ISS_Satellite.Form1()
+            Dim turned = tracker.ConvertECIToECEF(7000, 0, 100, Math.PI / 2)
+            Assert.Equal((0.0, -7000.0, 100.0), (Math.Round(turned.Item1, 9), turned.Item2, turned.Item3))
+            Dim turnedBack = satellite.ConvertECIToECEF(0, -7000, 100, -Math.PI / 2)
+            Assert.Equal((7000.0, 0.0, 100.0), (turnedBack.x, Math.Round(turnedBack.y, 9), turnedBack.z))
+        End Using
+    End Sub
+End Class
