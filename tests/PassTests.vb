@@ -2,14 +2,7 @@ Imports System.Globalization
 Imports System.Text.RegularExpressions
 
 Public Class PassTests
-    Const Tle2 As String = "2 25544  51.6400 208.9163 0006317  69.9862  25.2906 15.49560066 10001"
     Shared ReadOnly Row As New Regex("^(\d{4}-\d\d-\d\d \d\d:\d\d)  Az= *([\d.]+)°  El= *(-?[\d.]+)°  Range= *([\d.]+) km(  Orbit= (\d+))?$")
-
-    ''' <summary>An ISS orbit whose epoch is now (the pass window is always today's).</summary>
-    Private Shared Function IssTle(epoch As DateTime, Optional bstar As String = " 10270-3") As String
-        Dim day As Double = epoch.DayOfYear + epoch.TimeOfDay.TotalDays
-        Return $"1 25544U 98067A   {epoch:yy}{day.ToString("000.00000000", CultureInfo.InvariantCulture)}  .00016717  00000-0 {bstar} 0  9005" & vbCrLf & Tle2
-    End Function
 
     ''' <summary>Fills in the TLE and a station in Tokyo, then clicks "通過時刻" and saves.</summary>
     Private Shared Function Predict(button As Button, tle As TextBox, station() As TextBox, folder As String, elements As String) As String
@@ -17,7 +10,8 @@ Public Class PassTests
         station(0).Text = "139.7"
         station(1).Text = "35.7"
         station(2).Text = "40"
-        Assert.Equal({"予測データの出力が完了しました。"}, Click(button).Skip(1))
+        button.PerformClick()
+        Assert.Equal("予測データの出力が完了しました。", Answered.Last())
         Return Path.Combine(folder, "SGP4Data", "iss_pass.txt")
     End Function
 
@@ -77,7 +71,9 @@ Public Class PassTests
         Dim folder As String = NewDataFolder()
         Using form = Shown(Of SGP4Wrapp.Form1)()
             form.TextBox1.Text = IssTle(DateTime.UtcNow)
-            Assert.Single(Click(form.Button3, accept:=False))
+            Accept = False
+            form.Button3.PerformClick()
+            Assert.Single(Answered)
         End Using
         Assert.Empty(Directory.GetFiles(Path.Combine(folder, "SGP4Data")))
     End Sub

@@ -30,7 +30,7 @@ Public Class SettingsTests
             form.RadioButton1.Checked = True
             form.RadioButton3.Checked = True
             form.ComboBox1.SelectedIndex = 3
-            Click(form.Button2)
+            form.Button2.PerformClick()
             Assert.True(form.IsDisposed)
         End Using
         Assert.Equal({Tle1, Tle2, "139.7", "35.6", "40", "145.8", "COM7", "3", "30", "40", "700", "400", "FT-991A", "A"}, IO.File.ReadAllLines(file))
@@ -55,7 +55,7 @@ Public Class SettingsTests
         Using form = Shown(Of ISS_Satellite.Form1)()
             form.TextBox4.Text = "120"
             form.RadioButton2.Checked = True
-            Click(form.Button3)
+            form.Button3.PerformClick()
             Assert.True(form.IsDisposed)
         End Using
         ' The VFO is always stored as "A".
@@ -79,7 +79,7 @@ Public Class SettingsTests
         Dim file As String = WriteSettings("ISS_SatelliteData", Tle1, Tle2, "139.7", "35.6", "40", "145.99", "437.8", "5", "0", "30", "40", "700", "400", "FT-817", "A")
         Using form = Shown(Of ISS_Satellite.Form1)()
             Assert.True(form.RadioButton4.Checked)
-            Click(form.Button3)
+            form.Button3.PerformClick()
         End Using
         Assert.Equal("IC-7100", IO.File.ReadAllLines(file)(13))
     End Sub
