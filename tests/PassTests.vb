@@ -38,13 +38,17 @@ Public Class PassTests
         Next
     End Sub
 
+    Private Shared Sub AssertTrackerPasses(epoch As DateTime, elements As String)
+        Dim folder As String = NewDataFolder()
+        Using form = Shown(Of SGP4Wrapp.Form1)()
+            AssertIssPasses(Predict(form.Button3, form.TextBox1, {form.TextBox3, form.TextBox4, form.TextBox5}, folder, elements), epoch)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub TrackerPredictsThePasses()
-        Dim folder As String = NewDataFolder()
         Dim epoch As DateTime = DateTime.UtcNow
-        Using form = Shown(Of SGP4Wrapp.Form1)()
-            AssertIssPasses(Predict(form.Button3, form.TextBox1, {form.TextBox3, form.TextBox4, form.TextBox5}, folder, IssTle(epoch)), epoch)
-        End Using
+        AssertTrackerPasses(epoch, IssTle(epoch))
     End Sub
 
     <Fact>
@@ -58,12 +62,9 @@ Public Class PassTests
 
     <Fact>
     Public Sub EpochYearsFrom57To99AreInThe1900s()
-        Dim folder As String = NewDataFolder()
         ' Without drag (B* = 0) the orbit keeps its height for the decades since.
         Dim epoch As New DateTime(1999, 12, 16, 12, 0, 0)
-        Using form = Shown(Of SGP4Wrapp.Form1)()
-            AssertIssPasses(Predict(form.Button3, form.TextBox1, {form.TextBox3, form.TextBox4, form.TextBox5}, folder, IssTle(epoch, " 00000-0")), epoch)
-        End Using
+        AssertTrackerPasses(epoch, IssTle(epoch, " 00000-0"))
     End Sub
 
     <Fact>
