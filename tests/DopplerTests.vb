@@ -76,6 +76,8 @@ Public Class DopplerTests
         Using radio As New Radio(), form = Tracker(Nothing, Nothing, Shown(Of SGP4Wrapp.Form1)())
             form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(1, "Hz")
+            ' The labels follow the command, the azimuth and elevation last.
+            WaitFor(Function() form.TextBox2.Text <> "", 5)
             Assert.False(form.Button1.Enabled OrElse form.Button3.Enabled)
             Assert.Matches("^FA\d{9};", commands(0))
             AssertDoppler(145800000.0, commands(0))
