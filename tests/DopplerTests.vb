@@ -40,30 +40,6 @@ Public Class DopplerTests
         Assert.InRange(Hz(command), frequency * (1 - 8 / 299792.458), frequency * (1 + 8 / 299792.458))
     End Sub
 
-    Private Shared Function Tracker(radio As RadioButton, vfo As RadioButton, form As SGP4Wrapp.Form1) As SGP4Wrapp.Form1
-        form.TextBox1.Text = IssTle(DateTime.UtcNow)
-        form.TextBox3.Text = "139.7"
-        form.TextBox4.Text = "35.7"
-        form.TextBox5.Text = "40"
-        form.TextBox6.Text = "145.8"
-        form.TextBox7.Text = "5"
-        If radio IsNot Nothing Then radio.Checked = True
-        If vfo IsNot Nothing Then vfo.Checked = True
-        Return form
-    End Function
-
-    Private Shared Function Satellite(radio As RadioButton, form As ISS_Satellite.Form1) As ISS_Satellite.Form1
-        form.TextBox1.Text = IssTle(DateTime.UtcNow)
-        form.TextBox2.Text = "139.7"
-        form.TextBox3.Text = "35.7"
-        form.TextBox4.Text = "40"
-        form.TextBox5.Text = "145.99"
-        form.TextBox6.Text = "437.8"
-        form.TextBox7.Text = "5"
-        If radio IsNot Nothing Then radio.Checked = True
-        Return form
-    End Function
-
     ''' <summary>Save and exit, then the end of the tracking loop that it stops.</summary>
     Private Shared Sub SaveAndExit(form As ISS_Satellite.Form1)
         form.Button3.PerformClick()
@@ -73,7 +49,7 @@ Public Class DopplerTests
     <Fact>
     Public Sub TrackerTunesTheRadio()
         NewDataFolder()
-        Using radio As New Radio(), form = Tracker(Nothing, Nothing, Shown(Of SGP4Wrapp.Form1)())
+        Using radio As New Radio(), form = FilledIn(Shown(Of SGP4Wrapp.Form1)())
             form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(1, "Hz")
             ' The labels follow the command, the azimuth and elevation last.
@@ -90,7 +66,7 @@ Public Class DopplerTests
     <Fact>
     Public Sub SatelliteTunesUplinkAndDownlink()
         NewDataFolder()
-        Using radio As New Radio(), form = Satellite(Nothing, Shown(Of ISS_Satellite.Form1)())
+        Using radio As New Radio(), form = FilledIn(Shown(Of ISS_Satellite.Form1)())
             form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(2, "Hz")
             Assert.Matches("^仰角：-?\d+\.\d$", form.Label13.Text)
@@ -108,8 +84,10 @@ Public Class DopplerTests
     <InlineData(True, "^FE FE A2 E0 07 01 FD", "^FE FE A2 E0 00 (.. ){5}FD +frequency")>
     Public Sub TrackerSendsInTheRadiosForm(icom As Boolean, ParamArray expected() As String)
         NewDataFolder()
-        Using radio As New Radio(), form = Shown(Of SGP4Wrapp.Form1)()
-            Tracker(If(icom, form.RadioButton2, Nothing), form.RadioButton4, form).Button1.PerformClick()
+        Using radio As New Radio(), form = FilledIn(Shown(Of SGP4Wrapp.Form1)())
+            form.RadioButton2.Checked = icom
+            form.RadioButton4.Checked = True
+            form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(1, "Hz")
             Assert.All(expected.Zip(commands, Function(pattern, command) (pattern, command)), Sub(c) Assert.Matches(c.pattern, c.command))
             AssertDoppler(145800000.0, commands(expected.Length - 1))
@@ -123,8 +101,9 @@ Public Class DopplerTests
     <InlineData(4, "^FE FE 88 E0 1C 00 FD +TX/RX status asked, answered 00", "^FE FE 88 E0 25 01 (.. ){5}FD", "^FE FE 88 E0 1C 00 FD", "^FE FE 88 E0 25 00 (.. ){5}FD")>
     Public Sub SatelliteSendsInTheRadiosForm(radioNumber As Integer, ParamArray expected() As String)
         NewDataFolder()
-        Using radio As New Radio(), form = Shown(Of ISS_Satellite.Form1)()
-            Satellite(form.GroupBox1.Controls.OfType(Of RadioButton).Single(Function(button) button.Name = $"RadioButton{radioNumber}"), form).Button1.PerformClick()
+        Using radio As New Radio(), form = FilledIn(Shown(Of ISS_Satellite.Form1)())
+            form.GroupBox1.Controls.OfType(Of RadioButton).Single(Function(button) button.Name = $"RadioButton{radioNumber}").Checked = True
+            form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(2, "Hz")
             Assert.All(expected.Zip(commands, Function(pattern, command) (pattern, command)), Sub(c) Assert.Matches(c.pattern, c.command))
             Dim tunings = commands.Where(Function(command) command.EndsWith(" Hz")).ToArray()
@@ -137,7 +116,7 @@ Public Class DopplerTests
     <Fact>
     Public Sub TheIC7100IsNotRetunedWhileTransmitting()
         NewDataFolder()
-        Using radio As New Radio(transmitting:=True), form = Satellite(Nothing, Shown(Of ISS_Satellite.Form1)())
+        Using radio As New Radio(transmitting:=True), form = FilledIn(Shown(Of ISS_Satellite.Form1)())
             form.RadioButton4.Checked = True
             form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(2, "status asked")
@@ -150,7 +129,7 @@ Public Class DopplerTests
     <Fact>
     Public Sub APortThatCannotBeOpenedStartsNothing()
         NewDataFolder()
-        Using form = Tracker(Nothing, Nothing, Shown(Of SGP4Wrapp.Form1)())
+        Using form = FilledIn(Shown(Of SGP4Wrapp.Form1)())
             form.TextBox7.Text = "COM99"
             form.Button1.PerformClick()
             Assert.StartsWith("シリアルポートを開けません", Answered.Single())
@@ -172,7 +151,7 @@ Public Class DopplerTests
             ("ComboBox1", "", "ボーレートを正しく選択ください。")}
         Using form = Shown(Of ISS_Satellite.Form1)()
             For Each wrong In cases
-                Satellite(Nothing, form).Controls.Find(wrong.Item1, True).Single().Text = wrong.Item2
+                FilledIn(form).Controls.Find(wrong.Item1, True).Single().Text = wrong.Item2
                 If wrong.Item1 = "ComboBox1" Then form.ComboBox1.SelectedIndex = -1
                 form.Button1.PerformClick()
                 Assert.Equal(wrong.Item3, Answered.Last())

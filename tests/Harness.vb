@@ -67,6 +67,29 @@ Module Harness
             "2 25544  51.6400 208.9163 0006317  69.9862  25.2906 15.49560066 10001"
     End Function
 
+    ''' <summary>Fills in the ISS as of now, a station in Tokyo, 145.8 MHz and COM 5.</summary>
+    Function FilledIn(form As SGP4Wrapp.Form1) As SGP4Wrapp.Form1
+        form.TextBox1.Text = IssTle(DateTime.UtcNow)
+        form.TextBox3.Text = "139.7"
+        form.TextBox4.Text = "35.7"
+        form.TextBox5.Text = "40"
+        form.TextBox6.Text = "145.8"
+        form.TextBox7.Text = "5"
+        Return form
+    End Function
+
+    ''' <summary>Fills in the ISS as of now, a station in Tokyo, 145.99 / 437.8 MHz and COM 5.</summary>
+    Function FilledIn(form As ISS_Satellite.Form1) As ISS_Satellite.Form1
+        form.TextBox1.Text = IssTle(DateTime.UtcNow)
+        form.TextBox2.Text = "139.7"
+        form.TextBox3.Text = "35.7"
+        form.TextBox4.Text = "40"
+        form.TextBox5.Text = "145.99"
+        form.TextBox6.Text = "437.8"
+        form.TextBox7.Text = "5"
+        Return form
+    End Function
+
     ''' <summary>Calls one of the form's private methods.</summary>
     Function CallPrivate(form As Form, name As String, ParamArray args() As Object) As Object
         Return form.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, args)

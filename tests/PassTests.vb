@@ -4,12 +4,9 @@ Imports System.Text.RegularExpressions
 Public Class PassTests
     Shared ReadOnly Row As New Regex("^(\d{4}-\d\d-\d\d \d\d:\d\d)  Az= *([\d.]+)°  El= *(-?[\d.]+)°  Range= *([\d.]+) km(  Orbit= (\d+))?$")
 
-    ''' <summary>Fills in the TLE and a station in Tokyo, then clicks "通過時刻" and saves.</summary>
-    Private Shared Function Predict(button As Button, tle As TextBox, station() As TextBox, folder As String, elements As String) As String
+    ''' <summary>Puts the TLE in the filled-in form, then clicks "通過時刻" and saves.</summary>
+    Private Shared Function Predict(button As Button, tle As TextBox, folder As String, elements As String) As String
         tle.Text = elements
-        station(0).Text = "139.7"
-        station(1).Text = "35.7"
-        station(2).Text = "40"
         button.PerformClick()
         Assert.Equal("予測データの出力が完了しました。", Answered.Last())
         Return Path.Combine(folder, "SGP4Data", "iss_pass.txt")
@@ -40,8 +37,8 @@ Public Class PassTests
 
     Private Shared Sub AssertTrackerPasses(epoch As DateTime, elements As String)
         Dim folder As String = NewDataFolder()
-        Using form = Shown(Of SGP4Wrapp.Form1)()
-            AssertIssPasses(Predict(form.Button3, form.TextBox1, {form.TextBox3, form.TextBox4, form.TextBox5}, folder, elements), epoch)
+        Using form = FilledIn(Shown(Of SGP4Wrapp.Form1)())
+            AssertIssPasses(Predict(form.Button3, form.TextBox1, folder, elements), epoch)
         End Using
     End Sub
 
@@ -55,8 +52,8 @@ Public Class PassTests
     Public Sub SatellitePredictsThePasses()
         Dim folder As String = NewDataFolder()
         Dim epoch As DateTime = DateTime.UtcNow
-        Using form = Shown(Of ISS_Satellite.Form1)()
-            AssertIssPasses(Predict(form.Button2, form.TextBox1, {form.TextBox2, form.TextBox3, form.TextBox4}, folder, IssTle(epoch)), epoch)
+        Using form = FilledIn(Shown(Of ISS_Satellite.Form1)())
+            AssertIssPasses(Predict(form.Button2, form.TextBox1, folder, IssTle(epoch)), epoch)
         End Using
     End Sub
 
@@ -70,8 +67,7 @@ Public Class PassTests
     <Fact>
     Public Sub CancellingTheSaveDialogWritesNothing()
         Dim folder As String = NewDataFolder()
-        Using form = Shown(Of SGP4Wrapp.Form1)()
-            form.TextBox1.Text = IssTle(DateTime.UtcNow)
+        Using form = FilledIn(Shown(Of SGP4Wrapp.Form1)())
             Accept = False
             form.Button3.PerformClick()
             Assert.Single(Answered)

@@ -1,6 +1,8 @@
 Public Class SettingsTests
     Const Tle1 As String = "1 25544U 98067A   26350.50000000  .00016717  00000-0  10270-3 0  9005"
     Const Tle2 As String = "2 25544  51.6400 208.9163 0006317  69.9862  25.2906 15.49560066 10001"
+    Shared ReadOnly TrackerSettings() As String = {Tle1, Tle2, "139.7", "35.6", "40", "145.8", "5", "2", "30", "40", "700", "400", "IC-9700", "B"}
+    Shared ReadOnly SatelliteSettings() As String = {Tle1, Tle2, "139.7", "35.6", "40", "145.99", "437.8", "5", "1", "30", "40", "700", "400", "IC-9700", "B"}
 
     Private Shared Function WriteSettings(folder As String, ParamArray lines() As String) As String
         Dim file As String = Path.Combine(NewDataFolder(), folder, "settings.txt")
@@ -11,7 +13,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub TrackerStartRestoresTheSettings()
-        WriteSettings("SGP4Data", Tle1, Tle2, "139.7", "35.6", "40", "145.8", "5", "2", "30", "40", "700", "400", "IC-9700", "B")
+        WriteSettings("SGP4Data", TrackerSettings)
         Using form = Shown(Of SGP4Wrapp.Form1)()
             Assert.Equal("Satellite_Tracker　V1.3.5", form.Text)
             Assert.Equal(Tle1 & vbCrLf & Tle2, form.TextBox1.Text)
@@ -24,7 +26,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub TrackerSaveAndExitWritesTheFields()
-        Dim file As String = WriteSettings("SGP4Data", Tle1, Tle2, "139.7", "35.6", "40", "145.8", "5", "2", "30", "40", "700", "400", "IC-9700", "B")
+        Dim file As String = WriteSettings("SGP4Data", TrackerSettings)
         Using form = Shown(Of SGP4Wrapp.Form1)()
             form.TextBox7.Text = "COM7"
             form.RadioButton1.Checked = True
@@ -38,7 +40,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub SatelliteStartRestoresTheSettings()
-        WriteSettings("ISS_SatelliteData", Tle1, Tle2, "139.7", "35.6", "40", "145.99", "437.8", "5", "1", "30", "40", "700", "400", "IC-9700", "B")
+        WriteSettings("ISS_SatelliteData", SatelliteSettings)
         Using form = Shown(Of ISS_Satellite.Form1)()
             Assert.Equal("ISS_Satellite V1.2.8", form.Text)
             Assert.Equal(Tle1 & vbCrLf & Tle2, form.TextBox1.Text)
@@ -51,7 +53,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub SatelliteSaveAndExitWritesTheFields()
-        Dim file As String = WriteSettings("ISS_SatelliteData", Tle1, Tle2, "139.7", "35.6", "40", "145.99", "437.8", "5", "1", "30", "40", "700", "400", "IC-9700", "B")
+        Dim file As String = WriteSettings("ISS_SatelliteData", SatelliteSettings)
         Using form = Shown(Of ISS_Satellite.Form1)()
             form.TextBox4.Text = "120"
             form.RadioButton2.Checked = True
