@@ -65,6 +65,27 @@ Public Class PassTests
     End Sub
 
     <Fact>
+    Public Sub TleLinesTypedWithALoneLfArePredictedAndSaved()
+        ' Mono holds a typed Enter in the box as a lone LF.
+        Dim lines() As String = IssTle(DateTime.UtcNow).Split({vbCrLf}, StringSplitOptions.None)
+        Dim folder As String = NewDataFolder()
+        Using tracker = FilledIn(Shown(Of SGP4Wrapp.Form1)())
+            Dim passes As String = Predict(tracker.Button3, tracker.TextBox1, folder, String.Join(vbLf, lines))
+            Assert.NotEmpty(IO.File.ReadAllText(passes))
+            ' Else the next save dialog asks whether to replace it.
+            IO.File.Delete(passes)
+            tracker.Button2.PerformClick()
+        End Using
+        Using satellite = FilledIn(Shown(Of ISS_Satellite.Form1)())
+            Assert.NotEmpty(IO.File.ReadAllText(Predict(satellite.Button2, satellite.TextBox1, folder, String.Join(vbLf, lines))))
+            satellite.Button3.PerformClick()
+        End Using
+        For Each program In {"SGP4Data", "ISS_SatelliteData"}
+            Assert.Equal({lines(0), lines(1), "139.7", "35.7"}, IO.File.ReadAllLines(Path.Combine(folder, program, "settings.txt")).Take(4))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CancellingTheSaveDialogWritesNothing()
         Dim folder As String = NewDataFolder()
         Using form = FilledIn(Shown(Of SGP4Wrapp.Form1)())

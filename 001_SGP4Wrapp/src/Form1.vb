@@ -264,8 +264,8 @@ Public Class Form1
     '更新間隔　5秒
     Private Sub TrackSatellite(ByVal satFreq As Double, ByVal lon As Double, ByVal lat As Double, ByVal alt As Double)
         line1 = TextBox1.Text
-        ' TextBox1 must hold the two TLE lines separated by CR LF. Otherwise lines(1) throws.
-        Dim lines() As String = line1.Split({vbCrLf}, StringSplitOptions.None)
+        ' TextBox1 must hold the two TLE lines separated by CR LF or a lone LF. Otherwise lines(1) throws.
+        Dim lines() As String = line1.Split({vbCrLf, vbLf}, StringSplitOptions.None)
         line1 = lines(0)
         line2 = lines(1)
         'TLEの初期化
@@ -446,8 +446,8 @@ Public Class Form1
             val = "0"
         End If
         ' Has the same two-line precondition as TrackSatellite.
-        line1 = TextBox1.Text.Split({vbCrLf}, StringSplitOptions.None)(0)
-        line2 = TextBox1.Text.Split({vbCrLf}, StringSplitOptions.None)(1)
+        line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
+        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1)
 
         Dim lines() As String = {line1, line2, TextBox3.Text, TextBox4.Text, TextBox5.Text, TextBox6.Text, TextBox7.Text, val,
                                  Me.Left.ToString, Me.Top.ToString, Me.Width.ToString, Me.Height.ToString, radio, vfo}
@@ -491,8 +491,8 @@ Public Class Form1
 
         Dim filePath As String = sfd.FileName
 
-        line1 = TextBox1.Text.Split({vbCrLf}, StringSplitOptions.None)(0)
-        line2 = TextBox1.Text.Split({vbCrLf}, StringSplitOptions.None)(1)
+        line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
+        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1)
 
         '自局緯度経度高度
         Dim obsLon As Double = Double.Parse(TextBox3.Text)

@@ -525,8 +525,8 @@ Public Class Form1
         If dialog.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim outputPath As String = dialog.FileName 'ファイル出力
 
-        line1 = TextBox1.Text.Split(vbCrLf)(0)
-        line2 = TextBox1.Text.Split(vbCrLf)(1).Trim()
+        line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
+        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1).Trim()
         Dim lon As Double = Double.Parse(TextBox2.Text)
         Dim lat As Double = Double.Parse(TextBox3.Text)
         Dim alt As Double = Double.Parse(TextBox4.Text) / 1000 ' m → km
@@ -623,7 +623,7 @@ Public Class Form1
         End If
 
         ' ファイルが存在しない場合は作成、存在する場合は上書き
-        Dim tleLines As String() = TextBox1.Text.Split(vbCrLf)
+        Dim tleLines As String() = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)
         line1 = tleLines(0)
         ' If TextBox1 holds only one line, the second settings line is empty.
         line2 = If(tleLines.Length > 1, tleLines(1).Trim(), "")
@@ -717,7 +717,7 @@ Public Class Form1
         'この衛星座標変換関数がConvertECIToECEF（）である
 
         line1 = TextBox1.Text
-        Dim lines As String() = line1.Split(vbCrLf)
+        Dim lines As String() = line1.Split({vbCrLf, vbLf}, StringSplitOptions.None)
         line1 = lines(0).Trim()
         line2 = lines(1).Trim()
         InitializeTLE(line1, line2)
