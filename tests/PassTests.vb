@@ -68,16 +68,17 @@ Public Class PassTests
     Public Sub TleLinesTypedWithALoneLfArePredictedAndSaved()
         ' Mono holds a typed Enter in the box as a lone LF.
         Dim lines() As String = IssTle(DateTime.UtcNow).Split({vbCrLf}, StringSplitOptions.None)
+        Dim typed As String = String.Join(vbLf, lines)
         Dim folder As String = NewDataFolder()
         Using tracker = FilledIn(Shown(Of SGP4Wrapp.Form1)())
-            Dim passes As String = Predict(tracker.Button3, tracker.TextBox1, folder, String.Join(vbLf, lines))
+            Dim passes As String = Predict(tracker.Button3, tracker.TextBox1, folder, typed)
             Assert.NotEmpty(IO.File.ReadAllText(passes))
             ' Else the next save dialog asks whether to replace it.
             IO.File.Delete(passes)
             tracker.Button2.PerformClick()
         End Using
         Using satellite = FilledIn(Shown(Of ISS_Satellite.Form1)())
-            Assert.NotEmpty(IO.File.ReadAllText(Predict(satellite.Button2, satellite.TextBox1, folder, String.Join(vbLf, lines))))
+            Assert.NotEmpty(IO.File.ReadAllText(Predict(satellite.Button2, satellite.TextBox1, folder, typed)))
             satellite.Button3.PerformClick()
         End Using
         For Each program In {"SGP4Data", "ISS_SatelliteData"}
