@@ -2,12 +2,13 @@
  * Stand-in for the transceiver on the COM port (FT-991A, FT-991, FTX-1, IC-9700, IC-7100), a
  * device that is not to be had here.
  *
- *     radio [-t] NAME
+ *     radio [-t] [-e] NAME
  *
  * Opens a pseudo-terminal, links NAME in the current directory to it (Mono opens "COM5" as a
  * path), and prints each command that arrives on a line of its own: a Yaesu text command as
  * sent, with its frequency in Hz; an Icom CI-V frame as hex, with what it means. A frame that
- * asks the TX/RX status is answered as a radio does: receiving, or transmitting with -t.
+ * asks the TX/RX status is answered as a radio does: receiving, or transmitting with -t. With -e,
+ * each CI-V frame is echoed back, as a radio with CI-V echo on does, in the same write as its reply.
  * Removes the link when it is ended by SIGINT or SIGTERM.
  */
 #define _GNU_SOURCE
@@ -37,8 +38,11 @@ static long long from_bcd(const unsigned char *bcd)
     return hz;
 }
 
-static void civ_frame(int pty, const unsigned char *frame, int length, int transmitting)
+static void civ_frame(int pty, const unsigned char *frame, int length, int transmitting, int echo)
 {
+    unsigned char out[256 + 8];
+    int sent = echo ? length : 0;
+    memcpy(out, frame, sent);
     for (int i = 0; i < length; i++)
         printf("%02X ", frame[i]);
     unsigned char command = length > 5 ? frame[4] : 0;
@@ -51,17 +55,27 @@ static void civ_frame(int pty, const unsigned char *frame, int length, int trans
     } else if (command == 0x1C && length == 7 && frame[5] == 0x00) {
         unsigned char reply[] = {0xFE, 0xFE, frame[3], frame[2], 0x1C, 0x00, transmitting, 0xFD};
         printf(" TX/RX status asked, answered %02X\n", transmitting);
-        write(pty, reply, sizeof reply);
+        memcpy(out + sent, reply, sizeof reply);
+        sent += sizeof reply;
     } else {
         printf(" unknown\n");
     }
+    write(pty, out, sent);
 }
 
 int main(int argc, char **argv)
 {
-    int transmitting = argc == 3 && strcmp(argv[1], "-t") == 0;
-    if (argc != 2 + transmitting) {
-        fprintf(stderr, "usage: radio [-t] NAME\n");
+    int transmitting = 0, echo = 0, option;
+    while ((option = getopt(argc, argv, "te")) != -1) {
+        if (option == 't')
+            transmitting = 1;
+        else if (option == 'e')
+            echo = 1;
+        else
+            argc = 0;
+    }
+    if (optind != argc - 1) {
+        fprintf(stderr, "usage: radio [-t] [-e] NAME\n");
         return 2;
     }
     link_name = argv[argc - 1];
@@ -95,7 +109,7 @@ int main(int argc, char **argv)
             if (buffer[start] == '\r' || buffer[start] == '\n') {
                 start = i + 1;
             } else if (buffer[start] == 0xFE && buffer[i] == 0xFD) {
-                civ_frame(pty, buffer + start, i - start + 1, transmitting);
+                civ_frame(pty, buffer + start, i - start + 1, transmitting, echo);
                 start = i + 1;
             } else if (buffer[start] != 0xFE && buffer[i] == ';') {
                 printf("%.*s  %lld Hz\n", i - start + 1, (char *)buffer + start, atoll((char *)buffer + start + 2));

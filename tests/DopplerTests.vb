@@ -4,16 +4,16 @@ Imports System.Text.RegularExpressions
 Public Class DopplerTests
     ''' <summary>
     ''' The radio stand-in on COM5 in the working folder, where the programs open "5", and what
-    ''' it has printed.
+    ''' it has printed. With echo, it sends each CI-V frame back ahead of its reply.
     ''' </summary>
     Private Class Radio
         Implements IDisposable
         ReadOnly Printed As New ConcurrentQueue(Of String)
         ReadOnly Process As Process
 
-        Sub New(Optional transmitting As Boolean = False)
+        Sub New(Optional transmitting As Boolean = False, Optional echo As Boolean = False)
             Dim program As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "radio")
-            Process = Process.Start(New ProcessStartInfo(program, If(transmitting, "-t COM5", "COM5")) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Process = Process.Start(New ProcessStartInfo(program, If(transmitting, "-t ", "") & If(echo, "-e ", "") & "COM5") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             AddHandler Process.OutputDataReceived, Sub(sender, e) If e.Data IsNot Nothing Then Printed.Enqueue(e.Data)
             Process.BeginOutputReadLine()
             WaitFor(Function() Printed.Any(), 5)
@@ -113,16 +113,45 @@ Public Class DopplerTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub TheIC7100IsNotRetunedWhileTransmitting()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub TheIC7100IsNotRetunedWhileTransmitting(echo As Boolean)
         NewDataFolder()
-        Using radio As New Radio(transmitting:=True), form = FilledIn(Shown(Of ISS_Satellite.Form1)())
+        Using radio As New Radio(transmitting:=True, echo:=echo), form = FilledIn(Shown(Of ISS_Satellite.Form1)())
             form.RadioButton4.Checked = True
             form.Button1.PerformClick()
             Dim commands() As String = radio.Commands(2, "status asked")
             Assert.Equal(2, commands.Length)
             Assert.All(commands, Sub(command) Assert.EndsWith("answered 01", command))
             SaveAndExit(form)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailedTrackingLetsThePortGo()
+        NewDataFolder()
+        Using radio As New Radio(), form = FilledIn(Shown(Of ISS_Satellite.Form1)())
+            form.TextBox1.Text = form.TextBox1.Text.Split({vbCrLf}, StringSplitOptions.None)(0)
+            form.Button1.PerformClick()
+            Assert.StartsWith("エラー発生", Answered.Single())
+            Assert.True(form.Button1.Enabled)
+            Assert.False(CType(PrivateField(form, "serialPort"), IO.Ports.SerialPort).IsOpen)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheTrackerWindowStopsTracking()
+        NewDataFolder()
+        Using radio As New Radio(), form = FilledIn(Shown(Of SGP4Wrapp.Form1)())
+            form.Button1.PerformClick()
+            WaitFor(Function() form.TextBox2.Text <> "", 15)
+            form.Close()
+            Dim tracking As Threading.Thread = PrivateField(form, "trackingThread")
+            WaitFor(Function() Not tracking.IsAlive, 7)
+            Assert.False(tracking.IsAlive)
+            Assert.Empty(Answered)
+            Assert.False(CType(PrivateField(form, "serialPort"), IO.Ports.SerialPort).IsOpen)
         End Using
     End Sub
 
@@ -142,6 +171,7 @@ Public Class DopplerTests
         Dim cases = {
             ("TextBox1", "", "衛星の２ライン軌道要素を貼り付けてください。"),
             ("TextBox2", "361", "経度は 0 〜 360 の範囲で入力してください。"),
+            ("TextBox2", "abc", "経度は 0 〜 360 の範囲で入力してください。"),
             ("TextBox3", "91", "北緯は0～90の範囲で入力ください。"),
             ("TextBox4", "", "標高はゼロ以上を指定してください。"),
             ("TextBox4", "5001", "標高はゼロ以上、5000m以下を指定してください。"),
@@ -158,6 +188,24 @@ Public Class DopplerTests
                 Assert.True(form.Button1.Enabled)
             Next
             Assert.Equal(cases.Length, Answered.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABoxThatHoldsNoNumberIsReported()
+        NewDataFolder()
+        Using tracker = FilledIn(Shown(Of SGP4Wrapp.Form1)())
+            tracker.TextBox5.Text = "abc"
+            tracker.Button1.PerformClick()
+            Assert.Equal("経度・緯度・標高・周波数を正しく入力してください。", Answered.Last())
+            tracker.Button3.PerformClick()
+            Assert.Equal("経度・緯度・標高を正しく入力してください。", Answered.Last())
+            Assert.True(tracker.Button1.Enabled)
+        End Using
+        Using satellite = FilledIn(Shown(Of ISS_Satellite.Form1)())
+            satellite.TextBox4.Text = "abc"
+            satellite.Button2.PerformClick()
+            Assert.Equal("経度・北緯・標高を正しく入力してください。", Answered.Last())
         End Using
     End Sub
 

@@ -94,4 +94,9 @@ Module Harness
     Function CallPrivate(form As Form, name As String, ParamArray args() As Object) As Object
         Return form.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, args)
     End Function
+
+    ''' <summary>Reads one of the form's private fields.</summary>
+    Function PrivateField(form As Form, name As String) As Object
+        Return form.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form)
+    End Function
 End Module

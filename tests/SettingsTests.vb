@@ -39,6 +39,15 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub TrackerSavesBeforeAnyTleIsGiven()
+        Dim file As String = Path.Combine(NewDataFolder(), "SGP4Data", "settings.txt")
+        Using form = Shown(Of SGP4Wrapp.Form1)()
+            form.Button2.PerformClick()
+        End Using
+        Assert.Equal({"", "", "", "", "", "", "", "0"}, IO.File.ReadAllLines(file).Take(8))
+    End Sub
+
+    <Fact>
     Public Sub SatelliteStartRestoresTheSettings()
         WriteSettings("ISS_SatelliteData", SatelliteSettings)
         Using form = Shown(Of ISS_Satellite.Form1)()

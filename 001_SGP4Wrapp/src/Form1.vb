@@ -95,6 +95,11 @@ Public Class Form1
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        If Not (Double.TryParse(TextBox3.Text, Nothing) AndAlso Double.TryParse(TextBox4.Text, Nothing) AndAlso
+                Double.TryParse(TextBox5.Text, Nothing) AndAlso Double.TryParse(TextBox6.Text, Nothing)) Then
+            MessageBox.Show("経度・緯度・標高・周波数を正しく入力してください。")
+            Return
+        End If
         Dim Obslongitude As Double = Double.Parse(TextBox3.Text)
         Dim Obslatitude As Double = Double.Parse(TextBox4.Text)
         ' The field is in metres, and the geodetic conversion works in km.
@@ -263,7 +268,7 @@ Public Class Form1
 
     '更新間隔　5秒
     Private Sub TrackSatellite(ByVal satFreq As Double, ByVal lon As Double, ByVal lat As Double, ByVal alt As Double)
-        line1 = TextBox1.Text
+        line1 = CStr(Me.Invoke(New Func(Of String)(Function() TextBox1.Text)))
         ' TextBox1 must hold the two TLE lines separated by CR LF or a lone LF. Otherwise lines(1) throws.
         Dim lines() As String = line1.Split({vbCrLf, vbLf}, StringSplitOptions.None)
         line1 = lines(0)
@@ -296,7 +301,8 @@ Public Class Form1
             ' absent.
             Dim japanTime As DateTime = TimeZoneInfo.ConvertTimeFromUtc(DateTime.UtcNow,
                                      TimeZoneInfo.FindSystemTimeZoneById("Tokyo Standard Time"))
-            ' TrackSatellite runs on a worker thread, so label updates go through Invoke.
+            ' TrackSatellite runs on a worker thread, so label updates go through Invoke, as the read
+            ' of TextBox1 above does.
             Me.Invoke(New Action(
                 Sub()
                     Label12.Text = japanTime.ToString("yyyy年MM月dd日 HH時mm分ss秒")
@@ -445,9 +451,9 @@ Public Class Form1
         Else
             val = "0"
         End If
-        ' Has the same two-line precondition as TrackSatellite.
+        ' With no second TLE line, the second settings line is empty.
         line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
-        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1)
+        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None).ElementAtOrDefault(1)
 
         Dim lines() As String = {line1, line2, TextBox3.Text, TextBox4.Text, TextBox5.Text, TextBox6.Text, TextBox7.Text, val,
                                  Me.Left.ToString, Me.Top.ToString, Me.Width.ToString, Me.Height.ToString, radio, vfo}
@@ -495,6 +501,10 @@ Public Class Form1
         line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1)
 
         '自局緯度経度高度
+        If Not (Double.TryParse(TextBox3.Text, Nothing) AndAlso Double.TryParse(TextBox4.Text, Nothing) AndAlso Double.TryParse(TextBox5.Text, Nothing)) Then
+            MessageBox.Show("経度・緯度・標高を正しく入力してください。")
+            Exit Sub
+        End If
         Dim obsLon As Double = Double.Parse(TextBox3.Text)
         Dim obsLat As Double = Double.Parse(TextBox4.Text)
         Dim obsAlt As Double = Double.Parse(TextBox5.Text) / 1000
@@ -526,7 +536,8 @@ Public Class Form1
                                   TimeZoneInfo.FindSystemTimeZoneById("Tokyo Standard Time"))
 
         '0:00から3日後の23:59をUTCに変換
-        Dim startUTC As DateTime = New DateTime(nowJST.Year, nowJST.Month, nowJST.Day, 0, 0, 0).ToUniversalTime()
+        Dim startUTC As DateTime = TimeZoneInfo.ConvertTimeToUtc(New DateTime(nowJST.Year, nowJST.Month, nowJST.Day, 0, 0, 0),
+                                   TimeZoneInfo.FindSystemTimeZoneById("Tokyo Standard Time"))
         ' Three days minus one minute. With the inclusive one-minute loop below, this gives 4320
         ' samples.
         Dim endUTC As DateTime = startUTC.AddDays(3).AddMinutes(-1)
@@ -589,6 +600,9 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Closing the window by its title bar stops tracking as save and exit does.
+        running = False
+        If serialPort IsNot Nothing AndAlso serialPort.IsOpen Then serialPort.Close()
         Try
             ' RTS is dropped before closing so the line does not stay asserted.
             If serialPort2.IsOpen Then

@@ -443,6 +443,13 @@ Public Class Form1
             Return ""
         End If
 
+        ' 応答フレームの先頭を探す（要求のエコーや前の応答の残りを読み飛ばす）
+        Dim start As Integer = 0
+        Do While start + 8 < resp.Length AndAlso Not (resp(start) = &HFE AndAlso resp(start + 2) = &HE0 AndAlso resp(start + 4) = &H1C)
+            start += 1
+        Loop
+        resp = resp.Skip(start).Take(8).ToArray()
+
         ' CI‑Vフレーム検証
         ' [0]=FE, [1]=FE, [2]=E0, [3]=88, [4]=1C, [5]=00, [6]=データ, 最後=FD
         If resp(0) <> &HFE OrElse resp(1) <> &HFE OrElse
@@ -450,7 +457,7 @@ Public Class Form1
            resp(4) <> &H1C OrElse resp(5) <> &H0 OrElse
            resp(resp.Length - 1) <> &HFD Then
             ' The reply carries the addresses as E0 then 88, so an echo of the request, which
-            ' starts FE FE 88 E0, is rejected here.
+            ' starts FE FE 88 E0, is not taken for it.
             Return ""
         End If
 
@@ -471,8 +478,8 @@ Public Class Form1
         If serialPort Is Nothing OrElse serialPort.BytesToRead = 0 Then
             Return ""
         End If
-        ' Everything buffered is read in one call, so the bytes must start at a frame boundary for
-        ' ParseTxRxStatus to accept them.
+        ' Everything buffered is read in one call. ParseTxRxStatus looks for the reply among the
+        ' bytes read.
         Dim buffer(serialPort.BytesToRead - 1) As Byte
         serialPort.Read(buffer, 0, buffer.Length)
         Dim s = BitConverter.ToString(buffer).Replace("-", "")
@@ -527,6 +534,10 @@ Public Class Form1
 
         line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
         line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1).Trim()
+        If Not (Double.TryParse(TextBox2.Text, Nothing) AndAlso Double.TryParse(TextBox3.Text, Nothing) AndAlso Double.TryParse(TextBox4.Text, Nothing)) Then
+            MessageBox.Show("経度・北緯・標高を正しく入力してください。")
+            Exit Sub
+        End If
         Dim lon As Double = Double.Parse(TextBox2.Text)
         Dim lat As Double = Double.Parse(TextBox3.Text)
         Dim alt As Double = Double.Parse(TextBox4.Text) / 1000 ' m → km
@@ -551,7 +562,7 @@ Public Class Form1
         ' ❷ 当日0時JST ～ 3日後0時JST の1分前までを分単位で計算
         Dim jstNow = TimeZoneInfo.ConvertTimeFromUtc(DateTime.UtcNow, TimeZoneInfo.FindSystemTimeZoneById("Tokyo Standard Time"))
         Dim jstMidnight = New DateTime(jstNow.Year, jstNow.Month, jstNow.Day, 0, 0, 0)
-        Dim utcStart = jstMidnight.ToUniversalTime()
+        Dim utcStart = TimeZoneInfo.ConvertTimeToUtc(jstMidnight, TimeZoneInfo.FindSystemTimeZoneById("Tokyo Standard Time"))
         ' The window holds 3 × 1440 = 4320 one-minute steps, with start and end both included.
         Dim utcEnd = utcStart.AddDays(3).AddMinutes(-1)
 
@@ -826,7 +837,7 @@ Public Class Form1
             Return
         End If
 
-        If TextBox2.Text = "" Then
+        If Not Double.TryParse(TextBox2.Text, Nothing) Then
             MessageBox.Show("経度は 0 〜 360 の範囲で入力してください。")
             Return
         End If
@@ -839,7 +850,7 @@ Public Class Form1
             Return
         End If
 
-        If TextBox3.Text = "" Then
+        If Not Double.TryParse(TextBox3.Text, Nothing) Then
             MessageBox.Show("北緯は0～90の範囲で入力ください。")
             Return
         End If
@@ -850,7 +861,7 @@ Public Class Form1
             Return
         End If
 
-        If TextBox4.Text = "" Then
+        If Not Double.TryParse(TextBox4.Text, Nothing) Then
             MessageBox.Show("標高はゼロ以上を指定してください。")
             Return
         End If
@@ -863,7 +874,7 @@ Public Class Form1
             Return
         End If
 
-        If TextBox5.Text = "" Then
+        If Not Double.TryParse(TextBox5.Text, Nothing) Then
             MessageBox.Show("送信周波数を正しく入力ください。")
             Return
         End If
@@ -879,7 +890,7 @@ Public Class Form1
             Return
         End If
 
-        If TextBox6.Text = "" Then
+        If Not Double.TryParse(TextBox6.Text, Nothing) Then
             MessageBox.Show("受信周波数を正しく入力ください。")
             Return
         End If
@@ -950,7 +961,8 @@ Public Class Form1
             Await TrackSatellite(satUpFreq, satFreq, lon, lat, alt)
 
         Catch ex As Exception
-
+            ' The loop has ended, so the port is let go for the next start.
+            If serialPort IsNot Nothing AndAlso serialPort.IsOpen Then serialPort.Close()
             MessageBox.Show("エラー発生: " & ex.Message)
 
         Finally
