@@ -87,6 +87,19 @@ Public Class PassTests
     End Sub
 
     <Fact>
+    Public Sub PassesAskForBothTleLines()
+        NewDataFolder()
+        Dim line1 As String = IssTle(DateTime.UtcNow).Split({vbCrLf}, StringSplitOptions.None)(0)
+        Using tracker = FilledIn(Shown(Of SGP4Wrapp.Form1)()), satellite = FilledIn(Shown(Of ISS_Satellite.Form1)())
+            For Each button In {tracker.Button3, satellite.Button2}
+                button.FindForm().Controls.Find("TextBox1", True).Single().Text = line1
+                button.PerformClick()
+                Assert.Equal("衛星の２ライン軌道要素を貼り付けてください。", Answered.Last())
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CancellingTheSaveDialogWritesNothing()
         Dim folder As String = NewDataFolder()
         Using form = FilledIn(Shown(Of SGP4Wrapp.Form1)())

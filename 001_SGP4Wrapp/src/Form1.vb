@@ -497,6 +497,10 @@ Public Class Form1
 
         Dim filePath As String = sfd.FileName
 
+        If TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None).Length < 2 Then
+            MessageBox.Show("衛星の２ライン軌道要素を貼り付けてください。")
+            Exit Sub
+        End If
         line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
         line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1)
 
