@@ -218,18 +218,18 @@ Public Class Form1
             Try
                 ' These are the same 88/E0 address bytes that IsTransmittingAsync and
                 ' SendCivCommand use. Reply frames carry them in the reverse order.
-                Dim ControllerAddress As Byte = &H88
+                Dim TransceiverAddress As Byte = &H88
                 Dim VFOAddressA As Byte = &H1
                 Dim VFOAddressB As Byte = &H0
-                Dim ReceiverAddress As Byte = &HE0
+                Dim ControllerAddress As Byte = &HE0
                 Dim prefix As Byte()
                 ' ① プレフィックス作成時に直接配列作成
                 If vfo = "A" Then
                     ' Frame: FE FE, two address bytes, command 25, VFO selector (01 for A, 00 for
                     ' B), five BCD bytes, FD. That is 12 bytes in total.
-                    prefix = {&HFE, &HFE, ControllerAddress, ReceiverAddress, &H25, VFOAddressA}
+                    prefix = {&HFE, &HFE, TransceiverAddress, ControllerAddress, &H25, VFOAddressA}
                 Else
-                    prefix = {&HFE, &HFE, ControllerAddress, ReceiverAddress, &H25, VFOAddressB}
+                    prefix = {&HFE, &HFE, TransceiverAddress, ControllerAddress, &H25, VFOAddressB}
                 End If
 
                 ' ② BCD変換後の配列取得
@@ -261,16 +261,16 @@ Public Class Form1
 
         If serialPort IsNot Nothing AndAlso serialPort.IsOpen Then
             Try
-                Dim ControllerAddress As Byte = &HA2
+                Dim TransceiverAddress As Byte = &HA2
                 Dim VFOAddressA As Byte = &HD0
                 Dim VFOAddressB As Byte = &HD1
-                Dim ReceiverAddress As Byte = &HE0
+                Dim ControllerAddress As Byte = &HE0
                 Dim prefix As Byte()
 
                 If vfo = "A" Then
-                    prefix = {254, 254, ControllerAddress, ReceiverAddress, &H7, VFOAddressA, 253}
+                    prefix = {254, 254, TransceiverAddress, ControllerAddress, &H7, VFOAddressA, 253}
                 Else
-                    prefix = {254, 254, ControllerAddress, ReceiverAddress, &H7, VFOAddressB, 253}
+                    prefix = {254, 254, TransceiverAddress, ControllerAddress, &H7, VFOAddressB, 253}
                 End If
 
                 serialPort.Write(prefix, 0, prefix.Length)
@@ -279,9 +279,9 @@ Public Class Form1
 
                 ' ② BCD変換後の配列取得
                 Dim bcdData() As Byte = ConvertFrequencyToBCD(frequency)
-                Dim a1Prefix() As Byte = {254, 254, ControllerAddress, ReceiverAddress, &H0}
+                Dim frequencyCommand() As Byte = {254, 254, TransceiverAddress, ControllerAddress, &H0}
                 ' ③ 配列結合
-                Dim command() As Byte = a1Prefix.Concat(bcdData).Concat(New Byte() {&HFD}).ToArray()
+                Dim command() As Byte = frequencyCommand.Concat(bcdData).Concat(New Byte() {&HFD}).ToArray()
 
                 ' ④ 送信
                 serialPort.Write(command, 0, command.Length)
