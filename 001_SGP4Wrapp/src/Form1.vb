@@ -189,10 +189,10 @@ Public Class Form1
 
         ' The input is in minutes, so dividing by 1440 gives days added to the J2000 Julian date.
         Dim JD As Double = julianDateAtOrigin + currentTime_ECEF / 1440.0
-        Dim T As Double = (JD - 2451545.0) / 36525.0
+        Dim T As Double = (JD - julianDateAtOrigin) / 36525.0
 
 
-        Dim GMST As Double = 280.46061837 + 360.98564736629 * (JD - 2451545.0) + _
+        Dim GMST As Double = 280.46061837 + 360.98564736629 * (JD - julianDateAtOrigin) + _
                              0.000387933 * T ^ 2 - (T ^ 3) / 38710000.0
 
         ' Mod keeps the sign of the dividend, so a negative angle is brought back into 0–360. At
@@ -281,7 +281,7 @@ Public Class Form1
         Dim obsECEF As (Double, Double, Double) = (observerECEF.Item1, observerECEF.Item2, observerECEF.Item3)
 
         Dim lastDistance As Double = -1
-        Dim checkTime As DateTime
+        Dim j2000Epoch As DateTime
         Dim currentTimeECEF As Double
         Dim currentTimeECI As Double
         Dim x As Double, y As Double, z As Double
@@ -290,9 +290,9 @@ Public Class Form1
         Dim satECEF As (Double, Double, Double)
 
         While running
-            checkTime = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
+            j2000Epoch = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
             ' Minutes since J2000 (1 January 2000, 12:00 UTC), which is the unit GetGMST expects.
-            currentTimeECEF = (DateTime.UtcNow - checkTime).TotalDays * 1440
+            currentTimeECEF = (DateTime.UtcNow - j2000Epoch).TotalDays * 1440
             ' Minutes since 1970-01-01 00:00. This is the time value passed to the native position
             ' routine.
             currentTimeECI = (DateTime.UtcNow - New DateTime(1970, 1, 1)).TotalMinutes
@@ -554,7 +554,7 @@ Public Class Form1
         Using writer As New StreamWriter(filePath, False, System.Text.Encoding.UTF8)
             Dim risePrevious As Boolean = False
             Dim aosFlag As Boolean = False
-            Dim j2000Ref As DateTime = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
+            Dim j2000Epoch As DateTime = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
 
             ' The step is one minute. t is minutes since 1970, the same unit as in TrackSatellite.
             For t As Double = currentTimeECI To currentTimeECI2
@@ -562,7 +562,7 @@ Public Class Form1
                 '現在のUTC時刻
                 Dim currentUTC As DateTime = New DateTime(1970, 1, 1).AddMinutes(t)
                 'UTC時刻をJ2000エポックからの経過分に変換
-                Dim currentTimeECEF As Double = (currentUTC - j2000Ref).TotalDays * 1440.0
+                Dim currentTimeECEF As Double = (currentUTC - j2000Epoch).TotalDays * 1440.0
 
                 ComputeSatellitePosition(t, xEci, yEci, zEci)
                 Dim satECI = (xEci, yEci, zEci)

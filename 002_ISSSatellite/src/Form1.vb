@@ -577,12 +577,12 @@ Public Class Form1
         ' ---- 衛星位置を計算 ----
         Using writer As New IO.StreamWriter(outputPath, False, Encoding.UTF8)
             Dim withinPass As Boolean = False
-            Dim tleEpochBase As DateTime = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc) ' TLEの基準エポック（固定）
+            Dim j2000Epoch As DateTime = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc) ' J2000.0エポック（固定）
 
             For t As Double = startUtcMinutes To endUtcMinutes
                 Dim targetUtc As DateTime = New DateTime(1970, 1, 1).AddMinutes(t)
-                ' TLE基準からの経過分
-                Dim tsinceMinutes As Double = (targetUtc - tleEpochBase).TotalDays * 1440.0
+                ' J2000.0からの経過分
+                Dim currentTimeECEF As Double = (targetUtc - j2000Epoch).TotalDays * 1440.0
 
                 ' 衛星位置取得（ECI）
                 Dim eciX, eciY, eciZ As Double
@@ -591,7 +591,7 @@ Public Class Form1
                 ComputeSatellitePosition(t, eciX, eciY, eciZ)
                 Dim satECI = (eciX, eciY, eciZ)
                 ' ECEF変換し、距離、方位角、仰角計算
-                Dim gmst As Double = GetGMST(tsinceMinutes)
+                Dim gmst As Double = GetGMST(currentTimeECEF)
                 Dim satECEF = ConvertECIToECEF(satECI.Item1, satECI.Item2, satECI.Item3, gmst)
                 Dim distance = CalculateDistance(satECEF, obsECEF)
                 Dim azEl = CalculateAzEl(satECEF, obsECEF, lat, lon)
@@ -751,8 +751,8 @@ Public Class Form1
         Do While running
 
             ' 5秒間間隔
-            Dim tleEpochBase As New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
-            Dim tsinceMinutes As Double = (DateTime.UtcNow - tleEpochBase).TotalDays * 1440.0
+            Dim j2000Epoch As New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
+            Dim currentTimeECEF As Double = (DateTime.UtcNow - j2000Epoch).TotalDays * 1440.0
             Dim currentTime_SGP4 As Double = (DateTime.UtcNow - New DateTime(1970, 1, 1)).TotalMinutes
 
             ' 現在時刻（日本時間）を表示
@@ -763,7 +763,7 @@ Public Class Form1
             Dim eciX, eciY, eciZ As Double
             ComputeSatellitePosition(currentTime_SGP4, eciX, eciY, eciZ)
             ' ③ 衛星の現在時刻のGMSTを計算
-            Dim gmst As Double = GetGMST(tsinceMinutes)
+            Dim gmst As Double = GetGMST(currentTimeECEF)
 
             ' ④ ECI → ECEF 変換
             Dim satECEF = ConvertECIToECEF(eciX, eciY, eciZ, gmst)
