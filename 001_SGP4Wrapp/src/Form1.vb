@@ -445,17 +445,17 @@ Public Class Form1
 
     Private Sub SaveSettings()
         Dim index As Integer = ComboBox1.SelectedIndex
-        Dim val As String
+        Dim indexText As String
         If (index >= 0 And index < 4) Then
-            val = index.ToString()
+            indexText = index.ToString()
         Else
-            val = "0"
+            indexText = "0"
         End If
         ' With no second TLE line, the second settings line is empty.
         line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
         line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None).ElementAtOrDefault(1)
 
-        Dim lines() As String = {line1, line2, TextBox3.Text, TextBox4.Text, TextBox5.Text, TextBox6.Text, TextBox7.Text, val,
+        Dim lines() As String = {line1, line2, TextBox3.Text, TextBox4.Text, TextBox5.Text, TextBox6.Text, TextBox7.Text, indexText,
                                  Me.Left.ToString, Me.Top.ToString, Me.Width.ToString, Me.Height.ToString, radio, vfo}
 
         Directory.CreateDirectory(Path.GetDirectoryName(settingsFile))

@@ -629,12 +629,12 @@ Public Class Form1
     Private Sub SaveSettings()
 
         ' An unselected combo (−1) is stored as "0".
-        Dim interval As Integer = ComboBox1.SelectedIndex
-        Dim intervalStr As String
-        If interval >= 0 And interval < 4 Then
-            intervalStr = interval.ToString()
+        Dim index As Integer = ComboBox1.SelectedIndex
+        Dim indexText As String
+        If index >= 0 And index < 4 Then
+            indexText = index.ToString()
         Else
-            intervalStr = "0"
+            indexText = "0"
         End If
 
         ' ファイルが存在しない場合は作成、存在する場合は上書き
@@ -654,7 +654,7 @@ Public Class Form1
     TextBox5.Text,
     TextBox6.Text,
     TextBox7.Text,
-    intervalStr,
+    indexText,
     Me.Left.ToString(),
     Me.Top.ToString(),
     Me.Width.ToString(),
