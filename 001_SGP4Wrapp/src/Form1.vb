@@ -268,24 +268,21 @@ Public Class Form1
 
     '更新間隔　5秒
     Private Sub TrackSatellite(ByVal satFreq As Double, ByVal lon As Double, ByVal lat As Double, ByVal alt As Double)
-        line1 = CStr(Me.Invoke(New Func(Of String)(Function() TextBox1.Text)))
         ' TextBox1 must hold the two TLE lines separated by CR LF or a lone LF. Otherwise lines(1) throws.
-        Dim lines() As String = line1.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        Dim lines() As String = CStr(Me.Invoke(New Func(Of String)(Function() TextBox1.Text))).Split({vbCrLf, vbLf}, StringSplitOptions.None)
         line1 = lines(0)
         line2 = lines(1)
         'TLEの初期化
         InitializeTLE(line1, line2)
         Dim tleEpoch As Double = GetTleEpoch()
 
-        Dim observerECEF = ConvertGeodeticToECEF(lon, lat, alt)
-        Dim obsECEF As (Double, Double, Double) = (observerECEF.Item1, observerECEF.Item2, observerECEF.Item3)
+        Dim obsECEF = ConvertGeodeticToECEF(lon, lat, alt)
 
         Dim lastDistance As Double = -1
         Dim j2000Epoch As DateTime
         Dim currentTimeECEF As Double
         Dim currentTimeECI As Double
         Dim x As Double, y As Double, z As Double
-        Dim satECI As (Double, Double, Double)
         Dim gmst As Double
         Dim satECEF As (Double, Double, Double)
 
@@ -309,11 +306,10 @@ Public Class Form1
                 End Sub))
 
             ComputeSatellitePosition(currentTimeECI, x, y, z)
-            satECI = (x, y, z)
 
             '衛星とグランドステーション間の距離を計算
             gmst = GetGMST(currentTimeECEF)
-            satECEF = ConvertECIToECEF(satECI.Item1, satECI.Item2, satECI.Item3, gmst)
+            satECEF = ConvertECIToECEF(x, y, z, gmst)
             Dim currentDistance As Double = CalculateDistance(satECEF, obsECEF)
             Dim shiftedFrequency As Double = 0.0
 
@@ -532,8 +528,7 @@ Public Class Form1
         InitializeTLE(line1, line2)
 
         '地上局のECEF座標を計算
-        Dim observerECEF = ConvertGeodeticToECEF(obsLon, obsLat, obsAlt)
-        Dim obsECEF As (Double, Double, Double) = (observerECEF.Item1, observerECEF.Item2, observerECEF.Item3)
+        Dim obsECEF = ConvertGeodeticToECEF(obsLon, obsLat, obsAlt)
 
         ' 日本時間（JST）を取得して当日の00:00から3日後の23:59までを予測する
         Dim nowJST As DateTime = TimeZoneInfo.ConvertTimeFromUtc(DateTime.UtcNow,
@@ -553,7 +548,6 @@ Public Class Form1
 
         Using writer As New StreamWriter(filePath, False, System.Text.Encoding.UTF8)
             Dim risePrevious As Boolean = False
-            Dim aosFlag As Boolean = False
             Dim j2000Epoch As DateTime = New DateTime(2000, 1, 1, 12, 0, 0, DateTimeKind.Utc)
 
             ' The step is one minute. t is minutes since 1970, the same unit as in TrackSatellite.
@@ -565,10 +559,9 @@ Public Class Form1
                 Dim currentTimeECEF As Double = (currentUTC - j2000Epoch).TotalDays * 1440.0
 
                 ComputeSatellitePosition(t, xEci, yEci, zEci)
-                Dim satECI = (xEci, yEci, zEci)
                 'GMSTを計算して ECI→ECEF 変換
                 Dim gmstRad As Double = GetGMST(currentTimeECEF)
-                Dim satECEF = ConvertECIToECEF(satECI.Item1, satECI.Item2, satECI.Item3, gmstRad)
+                Dim satECEF = ConvertECIToECEF(xEci, yEci, zEci, gmstRad)
                 '地上局との距離、方位角、仰角を計算
                 Dim distance As Double = CalculateDistance(satECEF, obsECEF)
                 Dim azEl = CalculateAzEl(satECEF, obsECEF, obsLat, obsLon)
@@ -586,10 +579,8 @@ Public Class Form1
                         Dim apparentOrbit As Integer = revAtEpoch + CInt(Math.Floor(daysFromEpoch * meanMotion))
                         apparentOrbit += 1
                         writer.WriteLine($"{localTimestamp}  Az={az,6:F1}°  El={el,5:F1}°  Range={distance,7:F1} km  Orbit= {apparentOrbit}")
-                        aosFlag = True
                     Else
                         writer.WriteLine($"{localTimestamp}  Az={az,6:F1}°  El={el,5:F1}°  Range={distance,7:F1} km")
-                        aosFlag = False
                     End If
                     risePrevious = True
                 ElseIf risePrevious Then

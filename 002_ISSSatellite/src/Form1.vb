@@ -482,7 +482,6 @@ Public Class Form1
         ' bytes read.
         Dim buffer(serialPort.BytesToRead - 1) As Byte
         serialPort.Read(buffer, 0, buffer.Length)
-        Dim s = BitConverter.ToString(buffer).Replace("-", "")
         Return ParseTxRxStatus(buffer)
     End Function
     ''' <summary>
@@ -589,10 +588,9 @@ Public Class Form1
                 ' The DLL takes minutes since 1970, while GetGMST takes minutes since 2000-01-01
                 ' 12:00 UTC. Both describe the same instant targetUtc.
                 ComputeSatellitePosition(t, eciX, eciY, eciZ)
-                Dim satECI = (eciX, eciY, eciZ)
                 ' ECEF変換し、距離、方位角、仰角計算
                 Dim gmst As Double = GetGMST(currentTimeECEF)
-                Dim satECEF = ConvertECIToECEF(satECI.Item1, satECI.Item2, satECI.Item3, gmst)
+                Dim satECEF = ConvertECIToECEF(eciX, eciY, eciZ, gmst)
                 Dim distance = CalculateDistance(satECEF, obsECEF)
                 Dim azEl = CalculateAzEl(satECEF, obsECEF, lat, lon)
                 Dim azimuth As Double = azEl.Azimuth
@@ -731,8 +729,7 @@ Public Class Form1
         'ECI座標系から観測点からの方位角、仰角を求めるために、地球中心・地球と共に回転するECEF座標系に変換する必要がある
         'この衛星座標変換関数がConvertECIToECEF（）である
 
-        line1 = TextBox1.Text
-        Dim lines As String() = line1.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        Dim lines As String() = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)
         line1 = lines(0).Trim()
         line2 = lines(1).Trim()
         InitializeTLE(line1, line2)
@@ -740,7 +737,6 @@ Public Class Form1
 
         ' ② 観測点ECEF座標系への変換
         Dim obsECEF = ConvertGeodeticToECEF(lon, lat, alt)
-        Dim obs = (obsECEF.x, obsECEF.y, obsECEF.z)
         ' −1 means there is no previous sample, so the first cycle only displays and sends
         ' nothing. The first retune comes about 2.5 s after start.
         Dim prevDistance As Double = -1  ' 初期化
@@ -769,11 +765,11 @@ Public Class Form1
             Dim satECEF = ConvertECIToECEF(eciX, eciY, eciZ, gmst)
 
             ' ECEF座標にして距離を計算
-            Dim distance = CalculateDistance(satECEF, obs)
+            Dim distance = CalculateDistance(satECEF, obsECEF)
             Label14.Text = $"距離： {distance:F2} km"
 
             ' 細かく方位角、仰角を計算
-            Dim azEl = CalculateAzEl(satECEF, obs, lat, lon)
+            Dim azEl = CalculateAzEl(satECEF, obsECEF, lat, lon)
             Label12.Text = $"方位：{azEl.Azimuth:F1}"
             Label13.Text = $"仰角：{azEl.Elevation:F1}"
             ' 距離差から相対速度（変化量）計算（km）
