@@ -183,12 +183,12 @@ Public Class Form1
         Return elapsedSeconds
     End Function
 
-    Private Function GetGMST(currentTime_ECEF As Double) As Double
+    Private Function GetGMST(currentTimeECEF As Double) As Double
 
         Dim julianDateAtOrigin As Double = 2451545.0
 
         ' The input is in minutes, so dividing by 1440 gives days added to the J2000 Julian date.
-        Dim JD As Double = julianDateAtOrigin + currentTime_ECEF / 1440.0
+        Dim JD As Double = julianDateAtOrigin + currentTimeECEF / 1440.0
         Dim T As Double = (JD - julianDateAtOrigin) / 36525.0
 
 

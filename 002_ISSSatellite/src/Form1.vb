@@ -375,13 +375,13 @@ Public Class Form1
     ''' <summary>
     ''' Example: 0 minutes, i.e. 2000-01-01 12:00 UTC, gives 280.46°, about 4.895 rad.
     ''' </summary>
-    Private Function GetGMST(currentTime_ECEF As Double) As Double
-        ' currentTime_ECEF：J2000.0からの経過時間[分]
+    Private Function GetGMST(currentTimeECEF As Double) As Double
+        ' currentTimeECEF：J2000.0からの経過時間[分]
         ' JD2000.0基準 = JD 2451545.0
 
         ' ① ユリウス日
-        Dim jd = 2451545.0 + currentTime_ECEF / 1440.0
-        ' ※ currentTime_ECEFは分単位
+        Dim jd = 2451545.0 + currentTimeECEF / 1440.0
+        ' ※ currentTimeECEFは分単位
 
         Dim t = (jd - 2451545.0) / 36525.0  ' 世紀単位の経過時間
 
