@@ -448,8 +448,9 @@ Public Class Form1
             indexText = "0"
         End If
         ' With no second TLE line, the second settings line is empty.
-        line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
-        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None).ElementAtOrDefault(1)
+        Dim tleLines As String() = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        line1 = tleLines(0)
+        line2 = tleLines.ElementAtOrDefault(1)
 
         Dim lines() As String = {line1, line2, TextBox3.Text, TextBox4.Text, TextBox5.Text, TextBox6.Text, TextBox7.Text, indexText,
                                  Me.Left.ToString, Me.Top.ToString, Me.Width.ToString, Me.Height.ToString, radio, vfo}
@@ -493,12 +494,13 @@ Public Class Form1
 
         Dim filePath As String = sfd.FileName
 
-        If TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None).Length < 2 Then
+        Dim tleLines As String() = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        If tleLines.Length < 2 Then
             MessageBox.Show("衛星の２ライン軌道要素を貼り付けてください。")
             Exit Sub
         End If
-        line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
-        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1)
+        line1 = tleLines(0)
+        line2 = tleLines(1)
 
         '自局緯度経度高度
         If Not (Double.TryParse(TextBox3.Text, Nothing) AndAlso Double.TryParse(TextBox4.Text, Nothing) AndAlso Double.TryParse(TextBox5.Text, Nothing)) Then

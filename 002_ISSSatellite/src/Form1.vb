@@ -531,12 +531,13 @@ Public Class Form1
         If dialog.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim outputPath As String = dialog.FileName 'ファイル出力
 
-        If TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None).Length < 2 Then
+        Dim tleLines As String() = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        If tleLines.Length < 2 Then
             MessageBox.Show("衛星の２ライン軌道要素を貼り付けてください。")
             Exit Sub
         End If
-        line1 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(0)
-        line2 = TextBox1.Text.Split({vbCrLf, vbLf}, StringSplitOptions.None)(1).Trim()
+        line1 = tleLines(0)
+        line2 = tleLines(1).Trim()
         If Not (Double.TryParse(TextBox2.Text, Nothing) AndAlso Double.TryParse(TextBox3.Text, Nothing) AndAlso Double.TryParse(TextBox4.Text, Nothing)) Then
             MessageBox.Show("経度・北緯・標高を正しく入力してください。")
             Exit Sub
